@@ -1,0 +1,149 @@
+Option Strict Off
+Option Explicit On
+
+Module Parser
+	
+    ''' <summary>
+    ''' Returns True when str fits patrn. "{*}" and "{?}" turn on Like wildcards. A group such as
+    ''' "Score {&gt;5&lt;10} spam" tests the number after the text before "{". "Score 7.5 spam"
+    ''' matches, since 5 &lt; 7.5 &lt; 10 and the rest, "spam", equals the text after "}". A pattern
+    ''' without any brace group never matches.
+    ''' </summary>
+    Function blnFuncParser(ByVal str As String, ByVal patrn As String, Optional ByRef sr As IO.StreamWriter = Nothing) As Boolean
+        Dim blnIntervalMet As Boolean
+		Dim blnOldFormula, matched As Boolean
+        Dim intAsPos As Integer
+        Dim strNumericProcessed, strNumericExpression As String
+        Dim strLeft, strRight, strValue, strItem As String
+        Dim strMidCompare, intMidCompare As String
+        Dim i, intLenNumericExpression As Integer
+        Dim intAnyInt, intFirstPos As Integer
+
+        blnIntervalMet = 0
+
+        intAnyInt = -1
+
+        str = Trim(str)
+        patrn = Trim(patrn)
+
+        blnOldFormula = False
+        ' Wildcard tokens are replaced before the numeric search, so they are not read as a
+        ' numeric group.
+        matched = InStr(patrn, "{*}") <> 0
+
+        'if wildcards have been specified, do a normal patterns match!
+        If matched = True Then
+            patrn = Replace(patrn, "{*}", "*")
+            patrn = Replace(patrn, "{?}", "?")
+        Else
+            matched = InStr(patrn, "{?}") <> 0
+            If matched = True Then
+                patrn = Replace(patrn, "{?}", "?")
+            End If
+        End If
+	
+        ' Only the first remaining brace group is read.
+        intAsPos = InStr(1, patrn, "{", CompareMethod.Text)
+
+        If intAsPos > 0 Then
+            intFirstPos = InStr(intAsPos, patrn, "}", CompareMethod.Text)
+            If intFirstPos > 0 Then
+                blnOldFormula = True
+                strNumericExpression = Trim(Left(patrn, intAsPos - 1))
+                intLenNumericExpression = Len(strNumericExpression)
+                ' The prefix test is case-insensitive. On a mismatch intAnyInt stays -1 and the
+                ' result is False.
+                If StrComp(strNumericExpression, Left(str, intLenNumericExpression), CompareMethod.Text) = 0 Then
+                    strNumericExpression = Replace(Trim(Mid(patrn, intAsPos + 1, intFirstPos - intAsPos - 1)), " ", "")
+                    If strNumericExpression = "*" Then
+                        GoTo lblNoNumerics
+                    End If
+                    strNumericProcessed = Trim(Mid(str, intLenNumericExpression + 1))
+                    strValue = strNumericProcessed
+
+                    ' The number ends at the first character other than a digit, ".", "," or "-".
+                    ' The rest must equal the pattern text after "}".
+                    For i = 1 To Len(strNumericProcessed)
+                        strItem = Mid(strNumericProcessed, i, 1)
+                        If Not IsNumeric(strItem) And Not strItem = "." And Not strItem = "," And Not strItem = "-" Then
+                            strValue = Left(strNumericProcessed, i - 1)
+                            strNumericProcessed = Trim(Mid(strNumericProcessed, i))
+                            Exit For
+                        End If
+                    Next i
+                    ' Val reads only "." as the decimal point, so "7,5" becomes "7.5".
+                    strValue = Replace(strValue, ",", ".")
+                    If StrComp(strValue, strNumericProcessed) = 0 Then
+                        strNumericProcessed = ""
+                    End If
+                    strNumericExpression = Replace(strNumericExpression, ",", ".")
+                    strLeft = Left(strNumericExpression, 1)
+                    strRight = ""
+                    ' The expression must start with "<" or ">", otherwise the result is False.
+                    If strLeft = "<" Or strLeft = ">" Then
+                        strMidCompare = Trim(Mid(strNumericExpression, 2))
+                        intMidCompare = ""
+                        For i = 1 To Len(strMidCompare)
+                            strItem = Mid(strMidCompare, i, 1)
+                            If strItem = "<" Or strItem = ">" Then
+                                intMidCompare = strItem
+                                strRight = Trim(Mid(strMidCompare, i + 1))
+                                strMidCompare = Trim(Left(strMidCompare, i - 1))
+                                Exit For
+                            End If
+                        Next i
+                        If strLeft = "<" Then
+                            ' Bounds are exclusive. Only an opposite second operator adds a bound,
+                            ' and a repeated one is dropped.
+                            If Val(strValue) < Val(strMidCompare) Then
+                                If intMidCompare = ">" Then
+                                    If Val(strValue) > Val(strRight) Then
+                                        intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                    End If
+                                Else
+                                    intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                End If
+                            End If
+                        Else
+                            If Val(strValue) > Val(strMidCompare) Then
+                                If intMidCompare = "<" Then
+                                    If Val(strValue) < Val(strRight) Then
+                                        intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                    End If
+                                Else
+                                    intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                End If
+                            End If
+                        End If
+
+                    End If
+                End If
+            End If
+        End If
+
+lblNoNumerics:
+        If blnOldFormula Then
+            If intAnyInt = 0 Then
+                If matched Then
+                    ' UCase on both sides makes Like case-insensitive.
+                    If UCase(str) Like UCase(patrn) Then
+                        blnIntervalMet = True
+                    End If
+                Else
+                    blnIntervalMet = True
+                End If
+            End If
+        Else
+            If matched Then
+                If UCase(str) Like UCase(patrn) Then
+                    blnIntervalMet = True
+                Else
+                    blnIntervalMet = False
+                End If
+            End If
+        End If
+
+        blnFuncParser = blnIntervalMet
+    End Function
+
+End Module
