@@ -930,7 +930,6 @@ cout:
             ' ignore changes they did not receive from the user.
             blnRealClick = False
             StartAction()
-            frmAddEdit.Visible = True
 
             frmAddEdit.Text = "Edit Rule"
 
@@ -1050,8 +1049,8 @@ cout:
     End Sub
 
     Public Sub ShowForm()
-        ' ShowDialog fails on a form that is already visible, and cmdEdit makes frmAddEdit visible
-        ' first.
+        ' ShowDialog fails on a form that is already visible. cmdEdit does not show frmAddEdit first:
+        ' under Mono, ShowDialog disables every form it finds open, a form shown before among them.
         frmAddEdit.Visible = False
 
         'load form in modal mode:

@@ -240,7 +240,9 @@ Public Class frmAddEdit
         Return System.Text.RegularExpressions.Regex.IsMatch(email, emailFormat)
     End Function
 
-    Private Sub ComboSCL1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboSCL1.TextChanged
+    ' Mono raises no TextChanged when a drop-down list's selection changes, so the SCL boxes also
+    ' handle SelectedIndexChanged.
+    Private Sub ComboSCL1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboSCL1.TextChanged, ComboSCL1.SelectedIndexChanged
         If blnRealClick Then
             ' blnChanged1 is shared with ComboSMTPHeaders, so whichever of the two changed last
             ' sets it. The compare ignores case, so a case-only edit stays black.
@@ -254,7 +256,7 @@ Public Class frmAddEdit
         End If
 
     End Sub
-    Private Sub ComboSCL2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboSCL2.TextChanged
+    Private Sub ComboSCL2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboSCL2.TextChanged, ComboSCL2.SelectedIndexChanged
         If blnRealClick Then
             ' blnChanged2 is shared with txtValue in the same way.
             blnChanged2 = (StrComp(ComboSCL2.Text, sComboSCL2, vbTextCompare) <> 0)

@@ -80,9 +80,28 @@ Public Module Harness
                                        answer()
                                    End If
                                End Sub
+        ' A dialog still open after 20 seconds is closed, and the test fails.
+        Dim stuck As Boolean = False
+        Dim watchdog As New System.Windows.Forms.Timer With {.Interval = 20000}
+        AddHandler watchdog.Tick, Sub()
+                                      watchdog.Stop()
+                                      stuck = True
+                                      For Each f As Form In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToList()
+                                          f.Hide()
+                                      Next
+                                  End Sub
         timer.Start()
+        watchdog.Start()
         act()
         timer.Dispose()
+        watchdog.Dispose()
+        If stuck Then Throw New TimeoutException("The dialog was left open.")
+    End Sub
+
+    ''' <summary>Selects the row and clicks it, as a user does.</summary>
+    Public Sub ClickRow(ByVal lv As ListView, ByVal index As Integer)
+        lv.Items(index).Selected = True
+        lv.GetType().GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lv, {EventArgs.Empty})
     End Sub
 
     ''' <summary>Answers the message box on screen with the button of that caption.</summary>
