@@ -276,6 +276,7 @@ Namespace Interop.adodb
             If loc Is Nothing Then Throw Closed()
             loc = Nothing
             Fields.Path = Nothing
+            Fields.Values = New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         End Sub
     End Class
 

@@ -188,6 +188,55 @@ Public Class SetupJobsTest
     End Sub
 
     <Fact>
+    Public Sub J10_StoreWideRegistrationIsShownAndRemovedButNotCreated()
+        NewWorld()
+        Dim reg As String = Path.Combine(MailboxDir(SystemMailbox), "StoreEvents", "GlobalEvents", "SpamMover.reg")
+        Dim refused As Boolean = False
+        OnUiThread(Sub()
+                       Dim f As InstAllForm = StartMainWindow()
+                       f.btnInstall.PerformClick()
+                       Assert.NotEqual("", f.CreateRegistrationItem(f.FolderURL & "/" & SystemMailbox, "StoreEvents/GlobalEvents", "SpamMover.reg", "onsyncsave",
+                                                                     "SpamMover.SpamMover.SpamMoverCls", "ANY", " WHERE ""DAV:ishidden"" = FALSE", "65535", False))
+                       f.cmdRefreshSW.PerformClick()
+                       Assert.True(f.ListView1.Items(0).Checked)
+                       f.ListView1.Items(0).Checked = False
+                       Assert.Equal(Color.Red, f.ListView1.Items(0).ForeColor)
+                       f.btnChangeSW.PerformClick()
+                       Assert.False(File.Exists(reg))
+                       f.cmdRefreshSW.PerformClick()
+                       WithDialog(Sub() f.ListView1.Items(0).Checked = True, Function() AnswerMessageBox("OK"), Sub() refused = True)
+                       f.btnChangeSW.PerformClick()
+                   End Sub)
+        Assert.True(refused)
+        Assert.False(File.Exists(reg))
+    End Sub
+
+    <Fact>
+    Public Sub J11_PerMailboxRegistrationOfABoldMailboxIsCreatedShownAndRemoved()
+        NewWorld()
+        Dim reg As String = Path.Combine(MailboxDir("testuser"), "Inbox", "SpamMover.reg")
+        Dim refused As Boolean = False
+        OnUiThread(Sub()
+                       Dim f As InstAllForm = StartMainWindow()
+                       f.txtPriority.Text = "100"
+                       f.btnInstall.PerformClick()
+                       WithDialog(Sub() f.ListView3.Items(0).Checked = True, Function() AnswerMessageBox("OK"), Sub() refused = True)
+                       Assert.NotEqual(Color.Red, f.ListView3.Items(0).ForeColor)
+                       f.ListView3.Items(2).Checked = True
+                       Assert.Equal(Color.Red, f.ListView3.Items(2).ForeColor)
+                       f.btnChange.PerformClick()
+                       Assert.True(File.Exists(reg))
+                       f.cmdRefreshFolders.PerformClick()
+                       Assert.True(f.ListView3.Items(2).Checked)
+                       f.ListView3.Items(2).Checked = False
+                       f.btnChange.PerformClick()
+                   End Sub)
+        Assert.True(refused)
+        Assert.False(File.Exists(reg))
+        Assert.False(File.Exists(Path.Combine(MailboxDir("alice"), "Inbox", "SpamMover.reg")))
+    End Sub
+
+    <Fact>
     Public Sub J12_AddressPickerListsRecipientsWithKindAndCopiesOnClick()
         NewWorld()
         Dim kinds As String() = Nothing
