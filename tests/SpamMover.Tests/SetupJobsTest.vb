@@ -263,11 +263,21 @@ Public Class SetupJobsTest
         NewWorld()
         OnUiThread(Sub()
                        Dim f As InstAllForm = StartMainWindow()
-                       Dim names As Func(Of String) = Function() String.Join(",", f.ListView3.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
-                       HandleColumnClick(2, f.ListView3.ListViewItemSorter, f.ListView3)
-                       Assert.Equal("alice,bob,testuser", names())
-                       HandleColumnClick(2, f.ListView3.ListViewItemSorter, f.ListView3)
-                       Assert.Equal("testuser,bob,alice", names())
+                       Dim column As Func(Of ListView, Integer, String) = Function(lv, c)
+                                                                             lv.GetType().GetMethod("OnColumnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lv, {New ColumnClickEventArgs(c)})
+                                                                             Return String.Join(",", lv.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(c).Text))
+                                                                         End Function
+                       Assert.Equal("alice,bob,testuser", column(f.ListView3, 2))
+                       Assert.Equal("testuser,bob,alice", column(f.ListView3, 2))
+                       Dim addresses As New List(Of String)
+                       WithDialog(Sub() f.cmdAdd.PerformClick(),
+                                  Function() Dialog.Visible AndAlso Dialog.sComboAction IsNot Nothing,
+                                  Sub()
+                                      addresses.Add(column(Dialog.ListView4, 2))
+                                      addresses.Add(column(Dialog.ListView4, 2))
+                                      Dialog.cmdCancel.PerformClick()
+                                  End Sub)
+                       Assert.Equal({"Contact,Group,Public Folder,User,User,User,User (disabled)", "User (disabled),User,User,User,Public Folder,Group,Contact"}, addresses)
                    End Sub)
     End Sub
 
