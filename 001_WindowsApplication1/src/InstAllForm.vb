@@ -1055,6 +1055,8 @@ cout:
 
         'load form in modal mode:
         frmAddEdit.ShowDialog()
+        ' frmAddEdit ends with Hide, after which Mono does not enable the forms ShowDialog disabled.
+        Me.Enabled = True
 
     End Sub
 
