@@ -78,6 +78,9 @@ Namespace Interop.adodb
 
         Public Sub CommitTrans()
         End Sub
+
+        Public Sub RollbackTrans()
+        End Sub
     End Class
 
     Public Class [Property]

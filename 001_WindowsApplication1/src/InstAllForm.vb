@@ -484,6 +484,7 @@ cout:
         Dim cn As New Connection
         Dim rc As New Record
         Dim strURL As String
+        Dim lTrans As Integer
 
         Err.Clear()
         On Error GoTo cout
@@ -510,7 +511,7 @@ cout:
                     strURL = strURL & "/" & SubFolderName
                 End If
 
-                .BeginTrans()
+                lTrans = .BeginTrans()
 
                 ' adCreateOverwrite replaces an existing item of the same name, so registering a
                 ' mailbox twice does not fail on a duplicate.
@@ -540,12 +541,17 @@ cout:
                 rc.Close()
 
                 .CommitTrans()
+                lTrans = 0
 
                 CreateRegistrationItem = strURL
 
             End With
         End If
 cout:
+        ' What is still open is closed here, and an unfinished transaction is rolled back.
+        If rc.State <> 0 Then rc.Close()
+        If lTrans > 0 Then cn.RollbackTrans()
+        If cn.State <> 0 Then cn.Close()
         rc = Nothing
         cn = Nothing
 
@@ -601,6 +607,8 @@ cout:
         End If
 
 cout:
+        If rc.State <> 0 Then rc.Close()
+        If cn.State <> 0 Then cn.Close()
         rc = Nothing
         cn = Nothing
         If Err.Number <> 0 Then
@@ -905,7 +913,7 @@ cout:
         e.CancelEdit = True
     End Sub
 
-    Private Sub ListView2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListView2.Click
+    Private Sub ListView2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListView2.Click, ListView2.SelectedIndexChanged
         btnEnable()
     End Sub
 

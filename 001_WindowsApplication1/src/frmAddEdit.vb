@@ -25,10 +25,11 @@ Public Class frmAddEdit
 
 
     ''' <summary>
-    ''' This runs on every activation, not only the first show. Going back to the dialog from
-    ''' another window refills it and clears all change marks.
+    ''' This fills the dialog each time it is shown, not on activation, so going back to it from
+    ''' another window keeps the user's edits and change marks.
     ''' </summary>
-    Private Sub frmAddEdit_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub frmAddEdit_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
+        If Not Me.Visible Then Exit Sub
         ' While this is False, the TextChanged handlers ignore the values set below, so filling
         ' the form does not count as a user edit.
         blnRealClick = False
@@ -140,7 +141,7 @@ Public Class frmAddEdit
             li.SubItems.Add(sTarget)
             li = Nothing
         Else
-            If Not InstAllForm.ListView2.SelectedItems(0) Is Nothing Then
+            If InstAllForm.ListView2.SelectedItems.Count > 0 Then
                 Dim lit As ListViewItem
                 lit = InstAllForm.ListView2.SelectedItems(0)
                 If Option1.Checked = True Then

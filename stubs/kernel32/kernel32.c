@@ -1,8 +1,7 @@
 /* Stand-in for Windows' INI functions in kernel32 (GetPrivateProfileStringA and
  * WritePrivateProfileStringA), built into libkernel32.so where Mono looks for "kernel32".
  * Section and key names match without regard to case; backslashes in the path are folder
- * separators. The size and the result are 64-bit here: callers that declare them as 32-bit
- * read the low half, and only the low half of the size is used. */
+ * separators. */
 #include <ctype.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -80,10 +79,10 @@ static int is_key(const char *line, const char *key, const char **value)
     return strcasecmp(name, key) == 0;
 }
 
-long GetPrivateProfileStringA(const char *section, const char *key, const char *def,
-                              char *buffer, long size, const char *path)
+int GetPrivateProfileStringA(const char *section, const char *key, const char *def,
+                             char *buffer, int size, const char *path)
 {
-    int n = (int)size, in = 0;
+    int n = size, in = 0;
     size_t i, len = 0;
     const char *value = NULL;
     lines_t l;
@@ -99,11 +98,11 @@ long GetPrivateProfileStringA(const char *section, const char *key, const char *
     }
     if (!value) len = trimmed(def ? def : "", def ? strlen(def) : 0, buffer, n);
     free_lines(&l);
-    return (long)len;
+    return (int)len;
 }
 
-long WritePrivateProfileStringA(const char *section, const char *key, const char *value,
-                                const char *path)
+int WritePrivateProfileStringA(const char *section, const char *key, const char *value,
+                               const char *path)
 {
     lines_t l;
     size_t i, start = 0, end = 0, last = 0;

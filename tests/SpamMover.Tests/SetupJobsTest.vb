@@ -59,6 +59,8 @@ Public Class SetupJobsTest
                                       Dialog.txtEmailAddresses.Text = "not an address"
                                       okWhileIncomplete = Dialog.cmdOK.Enabled
                                       Dialog.txtEmailAddresses.Text = "dan@partner.example"
+                                      ' Coming back to the dialog from another window keeps what was typed.
+                                      Dialog.GetType().GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Dialog, {EventArgs.Empty})
                                       Dialog.cmdOK.PerformClick()
                                   End Sub)
                        Assert.Equal("New Rule", Dialog.Text)
@@ -101,6 +103,10 @@ Public Class SetupJobsTest
         NewWorld(TwoRules)
         OnUiThread(Sub()
                        Dim f As InstAllForm = StartMainWindow()
+                       ' A click on the list's empty part clears the selection; the rule buttons follow it.
+                       ClickRow(f.ListView2, 1)
+                       f.ListView2.SelectedItems.Clear()
+                       Assert.False(f.cmdDelete.Enabled OrElse f.cmdEdit.Enabled OrElse f.cmdMoveUp.Enabled)
                        ClickRow(f.ListView2, 0)
                        WithDialog(Sub() f.cmdDelete.PerformClick(), Function() AnswerMessageBox("Yes"), Sub() Return)
                        Assert.Equal({"SCL value is greater than 5|move to|Junk"}, RuleTexts(f))
