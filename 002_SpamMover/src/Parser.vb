@@ -71,11 +71,13 @@ Module Parser
                             Exit For
                         End If
                     Next i
-                    ' Val reads only "." as the decimal point, so "7,5" becomes "7.5".
-                    strValue = Replace(strValue, ",", ".")
                     If StrComp(strValue, strNumericProcessed) = 0 Then
                         strNumericProcessed = ""
                     End If
+                    ' Val reads only "." as the decimal point, so "7,5" becomes "7.5".
+                    strValue = Replace(strValue, ",", ".")
+                    ' With wildcards the rest only has to be Like the text after "}".
+                    If matched AndAlso UCase(strNumericProcessed) Like UCase(Trim(Mid(patrn, intFirstPos + 1))) Then strNumericProcessed = Trim(Mid(patrn, intFirstPos + 1))
                     strNumericExpression = Replace(strNumericExpression, ",", ".")
                     strLeft = Left(strNumericExpression, 1)
                     strRight = ""
@@ -125,8 +127,9 @@ lblNoNumerics:
         If blnOldFormula Then
             If intAnyInt = 0 Then
                 If matched Then
-                    ' UCase on both sides makes Like case-insensitive.
-                    If UCase(str) Like UCase(patrn) Then
+                    ' UCase on both sides makes Like case-insensitive. The group stands for its
+                    ' number as "*".
+                    If UCase(str) Like UCase(Left(patrn, intAsPos - 1) & "*" & Mid(patrn, intFirstPos + 1)) Then
                         blnIntervalMet = True
                     End If
                 Else

@@ -233,8 +233,8 @@ Public Class SpamMoverCls
                                                     ' only in the first line with that name.
                                                     If InStr(1, strSpamVal, "vbCrLf", CompareMethod.Text) > 0 Or InStr(1, strSpamVal, "vbTab", CompareMethod.Text) > 0 Then
 
-                                                        strSpamVal = Replace(strSpamVal, "vbCRLF", vbCrLf)
-                                                        strSpamVal = Replace(strSpamVal, "vbTAB", vbTab)
+                                                        strSpamVal = Replace(strSpamVal, "vbCRLF", vbCrLf, , , CompareMethod.Text)
+                                                        strSpamVal = Replace(strSpamVal, "vbTAB", vbTab, , , CompareMethod.Text)
 
                                                         If InStr(1, x, strSpamKey & ": " & strSpamVal, CompareMethod.Text) > 0 Then
                                                             blnChecks = True
@@ -360,8 +360,8 @@ Public Class SpamMoverCls
                                                             If Len(sHead) > 0 Then
                                                                 If InStr(1, strSpamVal, "vbCrLf", CompareMethod.Text) > 0 Or InStr(1, strSpamVal, "vbTab", CompareMethod.Text) > 0 Then
 
-                                                                    strSpamVal = Replace(strSpamVal, "vbCRLF", vbCrLf)
-                                                                    strSpamVal = Replace(strSpamVal, "vbTAB", vbTab)
+                                                                    strSpamVal = Replace(strSpamVal, "vbCRLF", vbCrLf, , , CompareMethod.Text)
+                                                                    strSpamVal = Replace(strSpamVal, "vbTAB", vbTab, , , CompareMethod.Text)
 
                                                                     If InStr(1, sHead, strSpamKey & ": " & strSpamVal, CompareMethod.Text) > 0 Then
                                                                         blnChecks = True
@@ -469,7 +469,7 @@ Public Class SpamMoverCls
 
                                                                         ' The original item is removed only after the pickup
                                                                         ' file has been written.
-                                                                        .DeleteRecord()
+                                                                        If Err.Number = 0 Then .DeleteRecord()
 
                                                                     End If
                                                                 End If
