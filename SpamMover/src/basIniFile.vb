@@ -5,7 +5,7 @@ Module basIniFile
 	
 	Public sIniFile As String
 	
-	Private Declare Function GetPrivateProfileString Lib "kernel32"  Alias "GetPrivateProfileStringA"(ByVal lpSectionName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpbuffurnedString As String, ByVal nBuffSize As Integer, ByVal lpFileName As String) As Integer
+	Private Declare Function GetPrivateProfileString Lib "kernel32"  Alias "GetPrivateProfileStringA"(ByVal lpSectionName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nBuffSize As Integer, ByVal lpFileName As String) As Integer
 	Private Declare Function WritePrivateProfileString Lib "kernel32"  Alias "WritePrivateProfileStringA"(ByVal lpSectionName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
 	
 	''' <summary>
@@ -31,17 +31,12 @@ Module basIniFile
         Call WritePrivateProfileString(sSection, sKeyName, sValue, sIniFile)
 	End Sub
 	Sub ProfileDeleteItem(ByVal sSection As String, ByVal sKeyName As String, ByVal sIniFile As String)
-		Dim sNullPad As String
-		sNullPad = CType(Nothing, String)
         ' A Nothing value makes the API delete the key.
-        Call WritePrivateProfileString(sSection, sKeyName, sNullPad, sIniFile)
+        Call WritePrivateProfileString(sSection, sKeyName, Nothing, sIniFile)
 	End Sub
 	Sub ProfileDeleteSection(ByVal sSection As String, ByVal sIniFile As String)
-		Dim sNullPad, sNullPad2 As String
-		sNullPad = CType(Nothing, String)
-		sNullPad2 = CType(Nothing, String)
         ' A Nothing key name makes the API delete the whole section.
-        Call WritePrivateProfileString(sSection, sNullPad, sNullPad2, sIniFile)
+        Call WritePrivateProfileString(sSection, Nothing, Nothing, sIniFile)
 	End Sub
 	
 End Module

@@ -4,7 +4,7 @@ Module basIniFile
 
     Public sIniFile As String
 
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpSectionName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpbuffurnedString As String, ByVal nBuffSize As Integer, ByVal lpFileName As String) As Integer
+    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpSectionName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nBuffSize As Integer, ByVal lpFileName As String) As Integer
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpSectionName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String) As Integer
 
     ''' <summary>
@@ -39,32 +39,23 @@ Module basIniFile
         'Arguments:          sSection - String, name of file section
         '                    sKeyName - String, name of key in the section
         '                    sValue - String, contains the string to write
-        Dim lpReturnedString As Long
-        lpReturnedString = WritePrivateProfileString(sSection, sKeyName, sValue, sIniFile)
+        WritePrivateProfileString(sSection, sKeyName, sValue, sIniFile)
     End Sub
 
     Public Sub ProfileDeleteItem(ByVal sSection As String, ByVal sKeyName As String, ByVal sIniFile As String)
         'Description:       Delete an item from .INI file
         'Arguments:         sSection - String, name of file section
         '                   sKeyName - String, name of key in the section
-        Dim lpReturnedString As Long
-        Dim sValue As String
         ' A null value removes the key instead of writing an empty one.
-        sValue = vbNullString
-        lpReturnedString = WritePrivateProfileString(sSection, sKeyName, sValue, sIniFile)
+        WritePrivateProfileString(sSection, sKeyName, vbNullString, sIniFile)
     End Sub
 
     Public Sub ProfileDeleteSection(ByVal sSection As String, ByVal sIniFile As String)
         'Description:       Delete a section (and all of its items) from .INI file
         'Arguments:         sSection - String, name of file section
         '                   sIniFile - .INI file name
-        Dim lpReturnedString As Long
-        Dim sKeyName As String
-        Dim sValue As String
         ' A null key name together with a null value removes the whole section.
-        sKeyName = vbNullString
-        sValue = vbNullString
-        lpReturnedString = WritePrivateProfileString(sSection, sKeyName, sValue, sIniFile)
+        WritePrivateProfileString(sSection, vbNullString, vbNullString, sIniFile)
     End Sub
 
 End Module
