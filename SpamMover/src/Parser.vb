@@ -11,50 +11,50 @@ Module Parser
     ''' </summary>
     Function blnFuncParser(ByVal str As String, ByVal patrn As String, Optional ByRef sr As IO.StreamWriter = Nothing) As Boolean
         Dim blnIntervalMet As Boolean
-		Dim blnOldFormula, matched As Boolean
-        Dim intAsPos As Integer
+		Dim blnNumericGroup, blnWildcards As Boolean
+        Dim intOpenPos As Integer
         Dim strNumericProcessed, strNumericExpression As String
-        Dim strLeft, strRight, strValue, strItem As String
-        Dim strMidCompare, intMidCompare As String
+        Dim strFirstOperator, strSecondBound, strValue, strItem As String
+        Dim strFirstBound, strSecondOperator As String
         Dim i, intLenNumericExpression As Integer
-        Dim intAnyInt, intFirstPos As Integer
+        Dim intRestCompare, intClosePos As Integer
 
-        blnIntervalMet = 0
+        blnIntervalMet = False
 
-        intAnyInt = -1
+        intRestCompare = -1
 
         str = Trim(str)
         patrn = Trim(patrn)
 
-        blnOldFormula = False
+        blnNumericGroup = False
         ' Wildcard tokens are replaced before the numeric search, so they are not read as a
         ' numeric group.
-        matched = InStr(patrn, "{*}") <> 0
+        blnWildcards = InStr(patrn, "{*}") <> 0
 
         'if wildcards have been specified, do a normal patterns match!
-        If matched = True Then
+        If blnWildcards = True Then
             patrn = Replace(patrn, "{*}", "*")
             patrn = Replace(patrn, "{?}", "?")
         Else
-            matched = InStr(patrn, "{?}") <> 0
-            If matched = True Then
+            blnWildcards = InStr(patrn, "{?}") <> 0
+            If blnWildcards = True Then
                 patrn = Replace(patrn, "{?}", "?")
             End If
         End If
 	
         ' Only the first remaining brace group is read.
-        intAsPos = InStr(1, patrn, "{", CompareMethod.Text)
+        intOpenPos = InStr(1, patrn, "{", CompareMethod.Text)
 
-        If intAsPos > 0 Then
-            intFirstPos = InStr(intAsPos, patrn, "}", CompareMethod.Text)
-            If intFirstPos > 0 Then
-                blnOldFormula = True
-                strNumericExpression = Trim(Left(patrn, intAsPos - 1))
+        If intOpenPos > 0 Then
+            intClosePos = InStr(intOpenPos, patrn, "}", CompareMethod.Text)
+            If intClosePos > 0 Then
+                blnNumericGroup = True
+                strNumericExpression = Trim(Left(patrn, intOpenPos - 1))
                 intLenNumericExpression = Len(strNumericExpression)
-                ' The prefix test is case-insensitive. On a mismatch intAnyInt stays -1 and the
-                ' result is False.
+                ' The prefix test is case-insensitive. On a mismatch intRestCompare stays -1 and
+                ' the result is False.
                 If StrComp(strNumericExpression, Left(str, intLenNumericExpression), CompareMethod.Text) = 0 Then
-                    strNumericExpression = Replace(Trim(Mid(patrn, intAsPos + 1, intFirstPos - intAsPos - 1)), " ", "")
+                    strNumericExpression = Replace(Trim(Mid(patrn, intOpenPos + 1, intClosePos - intOpenPos - 1)), " ", "")
                     If strNumericExpression = "*" Then
                         GoTo lblNoNumerics
                     End If
@@ -77,43 +77,43 @@ Module Parser
                     ' Val reads only "." as the decimal point, so "7,5" becomes "7.5".
                     strValue = Replace(strValue, ",", ".")
                     ' With wildcards the rest only has to be Like the text after "}".
-                    If matched AndAlso UCase(strNumericProcessed) Like UCase(Trim(Mid(patrn, intFirstPos + 1))) Then strNumericProcessed = Trim(Mid(patrn, intFirstPos + 1))
+                    If blnWildcards AndAlso UCase(strNumericProcessed) Like UCase(Trim(Mid(patrn, intClosePos + 1))) Then strNumericProcessed = Trim(Mid(patrn, intClosePos + 1))
                     strNumericExpression = Replace(strNumericExpression, ",", ".")
-                    strLeft = Left(strNumericExpression, 1)
-                    strRight = ""
+                    strFirstOperator = Left(strNumericExpression, 1)
+                    strSecondBound = ""
                     ' The expression must start with "<" or ">", otherwise the result is False.
-                    If strLeft = "<" Or strLeft = ">" Then
-                        strMidCompare = Trim(Mid(strNumericExpression, 2))
-                        intMidCompare = ""
-                        For i = 1 To Len(strMidCompare)
-                            strItem = Mid(strMidCompare, i, 1)
+                    If strFirstOperator = "<" Or strFirstOperator = ">" Then
+                        strFirstBound = Trim(Mid(strNumericExpression, 2))
+                        strSecondOperator = ""
+                        For i = 1 To Len(strFirstBound)
+                            strItem = Mid(strFirstBound, i, 1)
                             If strItem = "<" Or strItem = ">" Then
-                                intMidCompare = strItem
-                                strRight = Trim(Mid(strMidCompare, i + 1))
-                                strMidCompare = Trim(Left(strMidCompare, i - 1))
+                                strSecondOperator = strItem
+                                strSecondBound = Trim(Mid(strFirstBound, i + 1))
+                                strFirstBound = Trim(Left(strFirstBound, i - 1))
                                 Exit For
                             End If
                         Next i
-                        If strLeft = "<" Then
+                        If strFirstOperator = "<" Then
                             ' Bounds are exclusive. Only an opposite second operator adds a bound,
                             ' and a repeated one is dropped.
-                            If Val(strValue) < Val(strMidCompare) Then
-                                If intMidCompare = ">" Then
-                                    If Val(strValue) > Val(strRight) Then
-                                        intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                            If Val(strValue) < Val(strFirstBound) Then
+                                If strSecondOperator = ">" Then
+                                    If Val(strValue) > Val(strSecondBound) Then
+                                        intRestCompare = StrComp(strNumericProcessed, Trim(Mid(patrn, intClosePos + 1)), CompareMethod.Text)
                                     End If
                                 Else
-                                    intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                    intRestCompare = StrComp(strNumericProcessed, Trim(Mid(patrn, intClosePos + 1)), CompareMethod.Text)
                                 End If
                             End If
                         Else
-                            If Val(strValue) > Val(strMidCompare) Then
-                                If intMidCompare = "<" Then
-                                    If Val(strValue) < Val(strRight) Then
-                                        intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                            If Val(strValue) > Val(strFirstBound) Then
+                                If strSecondOperator = "<" Then
+                                    If Val(strValue) < Val(strSecondBound) Then
+                                        intRestCompare = StrComp(strNumericProcessed, Trim(Mid(patrn, intClosePos + 1)), CompareMethod.Text)
                                     End If
                                 Else
-                                    intAnyInt = StrComp(strNumericProcessed, Trim(Mid(patrn, intFirstPos + 1)), CompareMethod.Text)
+                                    intRestCompare = StrComp(strNumericProcessed, Trim(Mid(patrn, intClosePos + 1)), CompareMethod.Text)
                                 End If
                             End If
                         End If
@@ -124,12 +124,12 @@ Module Parser
         End If
 
 lblNoNumerics:
-        If blnOldFormula Then
-            If intAnyInt = 0 Then
-                If matched Then
+        If blnNumericGroup Then
+            If intRestCompare = 0 Then
+                If blnWildcards Then
                     ' UCase on both sides makes Like case-insensitive. The group stands for its
                     ' number as "*".
-                    If UCase(str) Like UCase(Left(patrn, intAsPos - 1) & "*" & Mid(patrn, intFirstPos + 1)) Then
+                    If UCase(str) Like UCase(Left(patrn, intOpenPos - 1) & "*" & Mid(patrn, intClosePos + 1)) Then
                         blnIntervalMet = True
                     End If
                 Else
@@ -137,7 +137,7 @@ lblNoNumerics:
                 End If
             End If
         Else
-            If matched Then
+            If blnWildcards Then
                 If UCase(str) Like UCase(patrn) Then
                     blnIntervalMet = True
                 Else
