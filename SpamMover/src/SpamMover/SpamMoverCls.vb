@@ -88,10 +88,10 @@ Public Class SpamMoverCls
 
     Public Sub OnSyncSave(ByVal pEventInfo As Interop.exoledb.IExStoreEventInfo, ByVal bstrURLItem As String, ByVal lFlags As Integer) Implements Interop.exoledb.IExStoreSyncEvents.OnSyncSave
         Dim intENum As Integer
-        Dim blnChecks, GetLinks As Boolean
+        Dim blnChecks, blnForward As Boolean
         Dim msg As Interop.CDOEX.Message
         Dim ds As Interop.CDOEX.IDataSource
-        Dim strds As String
+        Dim strDestUrl As String
         Dim stm As Interop.msado28.Stream
         Dim ev As Interop.exoledb.IExStoreDispEventInfo
         Dim Re As Interop.adodb.Record
@@ -110,25 +110,25 @@ Public Class SpamMoverCls
 
         On Error Resume Next
 
-        ' Example of the path derivation: ParentURL "file:a/b/c" gives strTempRule "a\b\",
+        ' Example of the path derivation: ParentURL "file:a/b/c" gives strMailboxPath "a\b\",
         ' strTempSourceFolder "file:a/b", strFinalSourceFolder "file:a/" and sPartialDir "b".
         ev = pEventInfo
         EvRec = ev.EventRecord
 
-        Dim strTempRule As String
-        strTempRule = Replace(EvRec.ParentURL, "/", "\")
-        strTempRule = Replace(strTempRule, "file:", "")
+        Dim strMailboxPath As String
+        strMailboxPath = Replace(EvRec.ParentURL, "/", "\")
+        strMailboxPath = Replace(strMailboxPath, "file:", "")
 
-        intENum = InStrRev(strTempRule, "\")
+        intENum = InStrRev(strMailboxPath, "\")
 
         sPartialDir = ""
         strFinalSourceFolder = ""
         strTempSourceFolder = ""
 
         If intENum > 0 Then
-            strTempRule = Left(strTempRule, intENum)
+            strMailboxPath = Left(strMailboxPath, intENum)
 
-            strTempSourceFolder = "file:" & Replace(Left(strTempRule, intENum - 1), "\", "/")
+            strTempSourceFolder = "file:" & Replace(Left(strMailboxPath, intENum - 1), "\", "/")
 
             'final source folder
             intENum = InStrRev(strTempSourceFolder, "/")
@@ -169,7 +169,7 @@ Public Class SpamMoverCls
                                         If StrComp(strAction, "Move To", CompareMethod.Text) = 0 Then
                                             'does spam folder exist, otherwise create
                                             CorrectSpamFolderName(strTempSourceFolder)
-                                            strSpamFolderUrl = "file:" & Replace(strTempRule, "\", "/") & strSpamFolderName
+                                            strSpamFolderUrl = "file:" & Replace(strMailboxPath, "\", "/") & strSpamFolderName
                                             ' CreateFolder also sets strSpamFolderUrl to sURL plus
                                             ' each non-blank segment. The move below uses that
                                             ' value.
@@ -222,11 +222,11 @@ Public Class SpamMoverCls
 
                                                 ' Any other key is looked up in the header block,
                                                 ' read from the field below as text.
-                                                Dim x As String
-                                                x = ""
+                                                Dim sHead As String
+                                                sHead = ""
 
-                                                x = .Fields("http://schemas.microsoft.com/mapi/proptag/0x007D001E").Value.ToString
-                                                If Len(x) > 0 Then
+                                                sHead = .Fields("http://schemas.microsoft.com/mapi/proptag/0x007D001E").Value.ToString
+                                                If Len(sHead) > 0 Then
                                                     ' A value written with the vbCRLF or vbTAB tokens
                                                     ' becomes a real line break or tab. It then matches
                                                     ' as "Key: value" anywhere in the header block, not
@@ -236,11 +236,11 @@ Public Class SpamMoverCls
                                                         strSpamVal = Replace(strSpamVal, "vbCRLF", vbCrLf, , , CompareMethod.Text)
                                                         strSpamVal = Replace(strSpamVal, "vbTAB", vbTab, , , CompareMethod.Text)
 
-                                                        If InStr(1, x, strSpamKey & ": " & strSpamVal, CompareMethod.Text) > 0 Then
+                                                        If InStr(1, sHead, strSpamKey & ": " & strSpamVal, CompareMethod.Text) > 0 Then
                                                             blnChecks = True
                                                         End If
                                                     Else
-                                                        blnChecks = CheckHeaders(x, sr)
+                                                        blnChecks = CheckHeaders(sHead, sr)
                                                     End If
                                                 End If
 
@@ -263,9 +263,9 @@ Public Class SpamMoverCls
 
                                                 ' A fresh GUID name plus overwrite on move means two
                                                 ' moved items never replace each other by name.
-                                                strds = strSpamFolderUrl & "/" & GetGUID() & ".eml"
+                                                strDestUrl = strSpamFolderUrl & "/" & GetGUID() & ".eml"
 
-                                                .MoveRecord(bstrURLItem, strds, , , Interop.adodb.MoveRecordOptionsEnum.adMoveOverWrite)
+                                                .MoveRecord(bstrURLItem, strDestUrl, , , Interop.adodb.MoveRecordOptionsEnum.adMoveOverWrite)
 
                                                 Exit For
                                             End If
@@ -406,13 +406,13 @@ Public Class SpamMoverCls
                                                                 sSourcePUF = Mid(sSourcePUF, intENum + 16)
                                                             End If
 
-                                                            GetLinks = True
+                                                            blnForward = True
 
                                                             ' The destination is a folder named after the bare
                                                             ' address, sitting beside the source folder.
-                                                            strds = strFinalSourceFolder & GetSMTPAddress(strSpamFolderName)
+                                                            strDestUrl = strFinalSourceFolder & GetSMTPAddress(strSpamFolderName)
 
-                                                            Re.Open(strds, , Interop.adodb.ConnectModeEnum.adModeRead)
+                                                            Re.Open(strDestUrl, , Interop.adodb.ConnectModeEnum.adModeRead)
                                                             Dim sDestPUF As String
                                                             sDestPUF = ""
                                                             sDestPUF = Trim$(Re.Fields("http://schemas.microsoft.com/exchange/permanenturl").Value.ToString)
@@ -425,13 +425,13 @@ Public Class SpamMoverCls
 
                                                             ' Forward only when the destination folder's
                                                             ' permanent URL equals the source folder's. If the
-                                                            ' destination has no permanent URL, GetLinks stays
+                                                            ' destination has no permanent URL, blnForward stays
                                                             ' True and the forward goes ahead.
                                                             If Len(sDestPUF) > 0 Then
-                                                                GetLinks = StrComp(sDestPUF, sSourcePUF, CompareMethod.Text) = 0
+                                                                blnForward = StrComp(sDestPUF, sSourcePUF, CompareMethod.Text) = 0
                                                             End If
 
-                                                            If GetLinks = True Then
+                                                            If blnForward = True Then
 
                                                                 Err.Clear()
                                                                 'will fail if item already open
