@@ -41,7 +41,7 @@ Public Class InstAllForm
         ListView3.ListViewItemSorter = lvwColumnSorter3
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub InstAllForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim ads As New ActiveDs.ADSystemInfo
         Dim nts As New ActiveDs.WinNTSystemInfo
         Dim de As New System.Object
@@ -104,7 +104,7 @@ Public Class InstAllForm
         cnn1.Provider = "ExOLEDB.DataSource"
     End Sub
 
-    Private Sub Form1_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub InstAllForm_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Activated
         ' Activated fires again whenever the form regains focus, for example after a message box
         ' closes, so the flag is set before any dialog can appear to keep this block running once.
         If blnNotFirstTime = False Then
@@ -156,9 +156,9 @@ Public Class InstAllForm
         Dim FirstName As String
         Dim Initials As String
         Dim LastName As String
-        Dim Email As String
+        Dim EmailDomain As String
         Dim EmailAddress As String
-        Dim EmailAddress1 As String
+        Dim EmailLocalPart As String
         Dim Alias1 As String
         Dim ExchServerName As String
         Dim rowCount As Long
@@ -237,12 +237,12 @@ Public Class InstAllForm
                     EmailAddress = ""
                     EmailAddress = rs.Fields("mail").Value.ToString() & ""
 
-                    EmailAddress1 = EmailAddress
-                    Email = EmailAddress
-                    i = InStr(EmailAddress1, "@")
+                    EmailLocalPart = EmailAddress
+                    EmailDomain = EmailAddress
+                    i = InStr(EmailLocalPart, "@")
                     If i > 1 Then
-                        EmailAddress1 = Mid$(EmailAddress1, 1, i - 1)
-                        Email = Mid$(Email, i + 1)
+                        EmailLocalPart = Mid$(EmailLocalPart, 1, i - 1)
+                        EmailDomain = Mid$(EmailDomain, i + 1)
                     End If
                     strSQL1 = "SystemMailbox{"
 
@@ -259,7 +259,7 @@ Public Class InstAllForm
                                 ' same two by address local part. The first answer other than -1
                                 ' ends the search.
                                 strSQL1 = FolderURL & "/" & NTname
-                                If EmailAddress1 <> "" Then
+                                If EmailLocalPart <> "" Then
                                     ' per-mailbox folder on a mailbox server from DARES temnplate
                                     lngRes = CheckItemExists(strSQL1, "StoreEvents/GlobalEvents", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                                     If lngRes = -1 Then
@@ -276,12 +276,12 @@ Public Class InstAllForm
                                 End If
                             End If
                         End If
-                        If EmailAddress1 <> "" Then
+                        If EmailLocalPart <> "" Then
                             If lngRes = -1 Then
-                                strSQL1 = FolderURL & "/" & EmailAddress1
+                                strSQL1 = FolderURL & "/" & EmailLocalPart
                                 lngRes = CheckItemExists(strSQL1, "StoreEvents/GlobalEvents", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                                 If lngRes = -1 Then
-                                    strSQL1 = FolderURL1 & "/" & EmailAddress1
+                                    strSQL1 = FolderURL1 & "/" & EmailLocalPart
                                     lngRes = CheckItemExists(strSQL1, "StoreEvents/GlobalEvents", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", True, cnn1)
                                 End If
                             End If
@@ -299,7 +299,7 @@ Public Class InstAllForm
                         If NTname <> "" Then
                             If lngRes = -1 Then
                                 strSQL1 = FolderURL & "/" & NTname
-                                If EmailAddress1 <> "" Then
+                                If EmailLocalPart <> "" Then
                                     ' per-mailbox folder on a mailbox server from DARES temnplate
                                     lngRes = CheckItemExists(strSQL1, "inbox", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                                     If lngRes = -1 Then
@@ -316,12 +316,12 @@ Public Class InstAllForm
                                 End If
                             End If
                         End If
-                        If EmailAddress1 <> "" Then
+                        If EmailLocalPart <> "" Then
                             If lngRes = -1 Then
-                                strSQL1 = FolderURL & "/" & EmailAddress1
+                                strSQL1 = FolderURL & "/" & EmailLocalPart
                                 lngRes = CheckItemExists(strSQL1, "inbox", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", False, cnn1)
                                 If lngRes = -1 Then
-                                    strSQL1 = FolderURL1 & "/" & EmailAddress1
+                                    strSQL1 = FolderURL1 & "/" & EmailLocalPart
                                     lngRes = CheckItemExists(strSQL1, "inbox", "SpamMover.reg", " AND ""DAV:ishidden"" = true AND ""DAV:isfolder"" = false ", True, cnn1)
                                 End If
                             End If
@@ -688,17 +688,11 @@ cout:
     End Sub
 
     Private Function GetUserName() As String
-        Dim wi As String
-        wi = System.Environment.UserName
-
-        Return wi
+        Return System.Environment.UserName
     End Function
 
     Private Function GetDomainNetBIOSName() As String
-        Dim wi As String
-        wi = System.Environment.UserDomainName
-
-        Return wi
+        Return System.Environment.UserDomainName
     End Function
 
     Private Sub HandleAction(ByVal Index As String)
@@ -1202,8 +1196,8 @@ cout:
         Dim iCnt As Integer
         Dim j As Integer
         Dim itm As String
-        Dim EmailAddress As String
-        Dim E1 As String
+        Dim EmailDomain As String
+        Dim EmailLocalPart As String
         Dim dn As String
 
         Const SubDir As String = "StoreEvents/GlobalEvents"
@@ -1219,25 +1213,25 @@ cout:
                 itm = Trim(ListView1.Items(i).SubItems(1).Text)
                 j = InStrRev(itm, "@")
 
-                E1 = itm
-                EmailAddress = itm
+                EmailLocalPart = itm
+                EmailDomain = itm
 
                 If j > 1 Then
-                    E1 = Mid$(E1, 1, j - 1)
-                    EmailAddress = Mid$(EmailAddress, j + 1)
+                    EmailLocalPart = Mid$(EmailLocalPart, 1, j - 1)
+                    EmailDomain = Mid$(EmailDomain, j + 1)
                 End If
 
                 If ListView1.Items(i).Checked = True Then
 
                     strRes = ""
 
-                    If (E1 <> "" And EmailAddress <> "") Then
-                        itm = "http://" & ComputerName & "/exadmin/" & EmailAddress & "/mbx/" & E1
+                    If (EmailLocalPart <> "" And EmailDomain <> "") Then
+                        itm = "http://" & ComputerName & "/exadmin/" & EmailDomain & "/mbx/" & EmailLocalPart
                         strRes = CreateRegistrationItem(itm, SubDir, "SpamMover.reg", "onsyncsave" _
                                                         , "SpamMover.SpamMover.SpamMoverCls", "ANY", " WHERE ""DAV:ishidden"" = FALSE", txtPriority.Text, False)
                     End If
-                    If E1 <> "" AndAlso strRes = "" Then
-                        itm = FolderURL & "/" & E1
+                    If EmailLocalPart <> "" AndAlso strRes = "" Then
+                        itm = FolderURL & "/" & EmailLocalPart
 
                         'test if it is store-wide (on CAS server)
 
@@ -1267,11 +1261,11 @@ cout:
                         End If
                     End If
                 Else
-                    itm = FolderURL & "/" & E1
+                    itm = FolderURL & "/" & EmailLocalPart
                     blnres = RemoveItem(itm, SubDir, "SpamMover.reg", False)
 
                     If blnres = False Then
-                        itm = FolderURL1 & "/" & E1
+                        itm = FolderURL1 & "/" & EmailLocalPart
                         blnres = RemoveItem(itm, SubDir, "SpamMover.reg", False)
                     End If
 
@@ -1323,8 +1317,8 @@ cout:
         Dim iCnt As Integer
         Dim j As Integer
         Dim itm As String
-        Dim EmailAddress As String
-        Dim E1 As String
+        Dim EmailDomain As String
+        Dim EmailLocalPart As String
         Dim dn As String
 
         Const SubDir As String = "inbox"
@@ -1341,18 +1335,18 @@ cout:
                 itm = Trim(ListView3.Items(i).SubItems(1).Text)
                 j = InStrRev(itm, "@")
 
-                E1 = itm
-                EmailAddress = itm
+                EmailLocalPart = itm
+                EmailDomain = itm
 
                 If j > 1 Then
-                    E1 = Mid$(E1, 1, j - 1)
-                    EmailAddress = Mid$(EmailAddress, j + 1)
+                    EmailLocalPart = Mid$(EmailLocalPart, 1, j - 1)
+                    EmailDomain = Mid$(EmailDomain, j + 1)
                 End If
                 If ListView3.Items(i).Checked = True Then
 
                     strRes = ""
-                    If E1 <> "" AndAlso strRes = "" Then
-                        itm = FolderURL & "/" & E1
+                    If EmailLocalPart <> "" AndAlso strRes = "" Then
+                        itm = FolderURL & "/" & EmailLocalPart
 
                         If dn = "" Then
                             'since we have just one inbox rule now, it is safe to assume that the first server is mailbox server
@@ -1361,7 +1355,7 @@ cout:
                             strRes = CreateRegistrationItem(itm, SubDir, "SpamMover.reg", "onsyncsave" _
                                                   , "SpamMover.SpamMover.SpamMoverCls", "SHALLOW", " WHERE ""DAV:ishidden"" = FALSE", txtPriority.Text, False)
                             If strRes = "" Then
-                                itm = FolderURL1 & "/" & E1
+                                itm = FolderURL1 & "/" & EmailLocalPart
                                 strRes = CreateRegistrationItem(itm, SubDir, "SpamMover.reg", "onsyncsave" _
                                                   , "SpamMover.SpamMover.SpamMoverCls", "SHALLOW", " WHERE ""DAV:ishidden"" = FALSE", txtPriority.Text, True)
                             End If
@@ -1370,7 +1364,7 @@ cout:
                             strRes = CreateRegistrationItem(itm, SubDir, "SpamMover.reg", "onsyncsave" _
                                                   , "SpamMover.SpamMover.SpamMoverCls", "SHALLOW", " WHERE ""DAV:ishidden"" = FALSE", txtPriority.Text, False)
                             If strRes = "" Then
-                                itm = FolderURL1 & "/" & E1
+                                itm = FolderURL1 & "/" & EmailLocalPart
                                 strRes = CreateRegistrationItem(itm, SubDir, "SpamMover.reg", "onsyncsave" _
                                                   , "SpamMover.SpamMover.SpamMoverCls", "SHALLOW", " WHERE ""DAV:ishidden"" = FALSE", txtPriority.Text, False)
                             End If
@@ -1397,10 +1391,10 @@ cout:
                         End If
                     End If
                 Else
-                    itm = FolderURL & "/" & E1
+                    itm = FolderURL & "/" & EmailLocalPart
                     blnres = RemoveItem(itm, SubDir, "SpamMover.reg", False)
                     If blnres = False Then
-                        itm = FolderURL1 & "/" & E1
+                        itm = FolderURL1 & "/" & EmailLocalPart
                         blnres = RemoveItem(itm, SubDir, "SpamMover.reg", False)
                     End If
                     If dn <> "" AndAlso blnres = False Then
@@ -1527,7 +1521,7 @@ cout:
     Private Sub cmdCheckAllSW_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheckAllSW.Click
         blnInteractive = False
 
-        Dim i As Integer, j As Integer, k As Integer
+        Dim i As Integer, k As Integer
         Dim Ch As Boolean
 
         If cmdCheckAllSW.Text = "Check All" Then
@@ -1569,7 +1563,7 @@ cout:
     ''' </summary>
     Private Sub cmdCheckAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheckAll.Click
         blnInteractive = False
-        Dim i As Integer, j As Integer, k As Integer
+        Dim i As Integer, k As Integer
         Dim Ch As Boolean
 
         If cmdCheckAll.Text = "Check All" Then
