@@ -17,36 +17,31 @@ Module basGlobals
 
     Public Sub RefreshList(ByVal s As String)
 
-        Dim LV As WindowsApplication1.frmAddEdit
         Dim i As Integer
 
         ' Errors are ignored here, so a failing item does not stop the rest of the loop.
         On Error Resume Next
-        LV = frmAddEdit
-        LV.txtEmailAddresses.Text = s
-        For i = 0 To LV.ListView4.Items.Count - 1
+        frmAddEdit.txtEmailAddresses.Text = s
+        For i = 0 To frmAddEdit.ListView4.Items.Count - 1
             ' Matching ignores case. Every matching item is selected and all others are
             ' deselected, so passing "" clears the selection.
-            If StrComp(s, LV.ListView4.Items(i).Text, vbTextCompare) = 0 Then
-                LV.ListView4.Items(i).Selected = True
-                LV.ListView4.Items(i).EnsureVisible()
+            If StrComp(s, frmAddEdit.ListView4.Items(i).Text, vbTextCompare) = 0 Then
+                frmAddEdit.ListView4.Items(i).Selected = True
+                frmAddEdit.ListView4.Items(i).EnsureVisible()
             Else
-                LV.ListView4.Items(i).Selected = False
+                frmAddEdit.ListView4.Items(i).Selected = False
             End If
         Next
 
     End Sub
     Public Sub RefreshComboTargets(ByVal s As String)
 
-        Dim L As WindowsApplication1.frmAddEdit
-
         On Error Resume Next
-        L = frmAddEdit
         ' The text is set to "" before s, so the last assignment is a real change even when s
         ' equals the current text. blnRealClick stays False for both assignments.
         blnRealClick = False
-        L.ComboTargets.Text = ""
-        L.ComboTargets.Text = s
+        frmAddEdit.ComboTargets.Text = ""
+        frmAddEdit.ComboTargets.Text = s
         blnRealClick = True
 
     End Sub
@@ -115,47 +110,45 @@ Module basGlobals
     Public Sub FillOutTheForm()
         Dim i As Integer
         Dim SCL2 As String
-        Dim LV As WindowsApplication1.frmAddEdit
         Dim Header As String
         Dim URL As String
 
-        LV = frmAddEdit
         Header = InstAllForm.ListView2.SelectedItems(0).SubItems(1).Text
         SCL2 = ""
         ' "SCL value is" is 12 characters long. For "SCL value is greater than 5", the last space
         ' splits the rest into "greater than" for ComboSCL1 and "5" for ComboSCL2.
         If (StrComp(Mid(Header, 1, 12), "SCL value is", vbTextCompare) = 0) Then
-            LV.Option2.Checked = True
+            frmAddEdit.Option2.Checked = True
             SCL2 = Trim(Mid(Header, 13))
             i = InStrRev(SCL2, " ")
             If (i > 0) Then
                 Header = Trim(Mid(SCL2, 1, i))
                 SCL2 = Trim(Mid(SCL2, i))
             End If
-            LV.ComboSMTPHeaders.Text = LV.ComboSMTPHeaders.Items(0)
-            LV.txtValue.Text = ""
-            LV.ComboSCL1.Text = Header
-            LV.ComboSCL2.Text = SCL2
+            frmAddEdit.ComboSMTPHeaders.Text = frmAddEdit.ComboSMTPHeaders.Items(0)
+            frmAddEdit.txtValue.Text = ""
+            frmAddEdit.ComboSCL1.Text = Header
+            frmAddEdit.ComboSCL2.Text = SCL2
         Else
-            LV.Option1.Checked = True
+            frmAddEdit.Option1.Checked = True
             ' "Subject: spam" becomes header "Subject:", which keeps the colon, and value "spam".
             i = InStr(1, Header, ":", vbTextCompare)
             If (i > 0) Then
                 SCL2 = Trim(Mid(Header, i + 1))
                 Header = Trim(Mid(Header, 1, i))
             End If
-            LV.ComboSMTPHeaders.Text = Header
-            LV.txtValue.Text = SCL2
-            LV.ComboSCL1.SelectedIndex = 1
-            LV.ComboSCL2.SelectedIndex = 6
+            frmAddEdit.ComboSMTPHeaders.Text = Header
+            frmAddEdit.txtValue.Text = SCL2
+            frmAddEdit.ComboSCL1.SelectedIndex = 1
+            frmAddEdit.ComboSCL2.SelectedIndex = 6
         End If
 
-        LV.ComboAction.Text = Trim(InstAllForm.ListView2.SelectedItems(0).SubItems(2).Text)
+        frmAddEdit.ComboAction.Text = Trim(InstAllForm.ListView2.SelectedItems(0).SubItems(2).Text)
         URL = Trim(InstAllForm.ListView2.SelectedItems(0).SubItems(3).Text)
         ' A "delete" rule has no target. A "forward to" target goes to the address list, and any
         ' other target goes to the combo box. The unused control is cleared.
-        If (LV.ComboAction.Text <> "delete") Then
-            If (LV.ComboAction.Text = "forward to") Then
+        If (frmAddEdit.ComboAction.Text <> "delete") Then
+            If (frmAddEdit.ComboAction.Text = "forward to") Then
                 RefreshList(URL)
                 RefreshComboTargets("")
             Else
@@ -164,8 +157,8 @@ Module basGlobals
             End If
         End If
         ' Both fields keep the rule's target as it was before editing.
-        LV.txtPrevURL.Text = URL
-        LV.txtPrevAddress.Text = URL
+        frmAddEdit.txtPrevURL.Text = URL
+        frmAddEdit.txtPrevAddress.Text = URL
 
     End Sub
 End Module

@@ -92,42 +92,42 @@ Public Class frmAddEdit
         i = -1
         ' get the strings
         ' type of rule if SCL is spam with some number or Do the following
-        Dim sD1, sPrevEmailAddress As String
+        Dim sAction, sPrevEmailAddress As String
         Dim sPrevURL As String
         sPrevURL = txtPrevURL.Text
         sPrevEmailAddress = txtPrevAddress.Text
         Dim sTarget, sEmailAddresses As String
-        Dim sD2, sD3 As String
+        Dim sHeader, sValue As String
         sTarget = Trim(ComboTargets.Text)
         sEmailAddresses = Trim(txtEmailAddresses.Text)
-        sD1 = Trim(ComboAction.Text)
+        sAction = Trim(ComboAction.Text)
         If Option1.Checked = True Then
-            sD2 = Trim(ComboSMTPHeaders.Text)
-            sD3 = Trim(txtValue.Text)
+            sHeader = Trim(ComboSMTPHeaders.Text)
+            sValue = Trim(txtValue.Text)
         Else
             ' An SCL rule is saved as one condition string, for example "SCL value is equal to 5".
-            sD2 = "SCL value is"
-            sD3 = Trim(ComboSCL1.Text) & " " & Trim(ComboSCL2.Text)
+            sHeader = "SCL value is"
+            sValue = Trim(ComboSCL1.Text) & " " & Trim(ComboSCL2.Text)
         End If
 
         ' And binds tighter than Or here, so this reads: any of action, header or value is blank,
         ' or a "move to" rule has no target, or a "forward to" rule has no address.
-        If sD2 = "" Or sD3 = "" Or sD1 = "" Or sTarget = "" And _
-            sD1 = "move to" Or sEmailAddresses = "" And sD1 = "forward to" Then
+        If sHeader = "" Or sValue = "" Or sAction = "" Or sTarget = "" And _
+            sAction = "move to" Or sEmailAddresses = "" And sAction = "forward to" Then
             MsgBox(" Please populate all fields")
             Exit Sub
         End If
 
         If Option1.Checked = True Then
             ' Only header rules get the trailing colon, so "Subject" is stored as "Subject:" and
-            ' "Subject:" is left as it is. sD2 cannot be empty here because of the check above.
-            If Mid(sD2, Len(sD2), 1) <> ":" Then sD2 = sD2 & ":"
+            ' "Subject:" is left as it is. sHeader cannot be empty here because of the check above.
+            If Mid(sHeader, Len(sHeader), 1) <> ":" Then sHeader = sHeader & ":"
         End If
         ' A delete rule stores the literal "<NULL>" as its target. A forward rule stores the
         ' address where a folder would go.
-        If sD1 = "delete" Then
+        If sAction = "delete" Then
             sTarget = "<NULL>"
-        ElseIf sD1 = "forward to" Then
+        ElseIf sAction = "forward to" Then
             sTarget = sEmailAddresses
             sPrevURL = sPrevEmailAddress
         End If
@@ -136,8 +136,8 @@ Public Class frmAddEdit
             ' "4".
             li = InstAllForm.ListView2.Items.Add(InstAllForm.ListView2.Items.Count + 1)
             i = li.Index
-            li.SubItems.Add(sD2 & " " & sD3)
-            li.SubItems.Add(sD1)
+            li.SubItems.Add(sHeader & " " & sValue)
+            li.SubItems.Add(sAction)
             li.SubItems.Add(sTarget)
             li = Nothing
         Else
@@ -145,9 +145,9 @@ Public Class frmAddEdit
                 Dim lit As ListViewItem
                 lit = InstAllForm.ListView2.SelectedItems(0)
                 If Option1.Checked = True Then
-                    lit.SubItems(1).Text = sD2 & " " & Trim(txtValue.Text)
+                    lit.SubItems(1).Text = sHeader & " " & Trim(txtValue.Text)
                 Else
-                    lit.SubItems(1).Text = sD2 & " " & sD3
+                    lit.SubItems(1).Text = sHeader & " " & sValue
                 End If
                 lit.SubItems(2).Text = Trim(ComboAction.Text)
                 lit.SubItems(3).Text = sTarget
@@ -213,7 +213,6 @@ Public Class frmAddEdit
         Dim blnChanged, blnEnable As Boolean
         blnChanged = (blnChanged1 Or blnChanged2 Or blnChanged3 Or blnChanged4 Or blnChanged5)
         blnEnable = False
-        'Ver3.5.2
         If ComboAction.Text = "move to" Then
             If Option1.Checked = True Then
                 blnEnable = ((Trim(ComboSMTPHeaders.Text) <> "") And (Trim(txtValue.Text) <> "") And (Trim(ComboTargets.Text) <> ""))
@@ -224,7 +223,6 @@ Public Class frmAddEdit
             If Option1.Checked = True Then
                 blnEnable = ((Trim(ComboSMTPHeaders.Text) <> "") And (Trim(txtValue.Text) <> ""))
             Else
-                'Ver 3.0.6
                 blnEnable = True
             End If
         ElseIf ComboAction.Text = "forward to" Then
@@ -352,10 +350,7 @@ Public Class frmAddEdit
     End Sub
 
     Private Sub ListView4_ColumnClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ColumnClickEventArgs) Handles ListView4.ColumnClick
-        Dim colnum As Integer
-        colnum = e.Column
-        ' Ver3.0.3
-        HandleColumnClick(colnum, lvwColumnSorter4, ListView4)
+        HandleColumnClick(e.Column, lvwColumnSorter4, ListView4)
     End Sub
 
     ''' <summary>
@@ -363,7 +358,6 @@ Public Class frmAddEdit
     ''' validates it.
     ''' </summary>
     Private Sub ListView4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListView4.Click
-        ' Commit Ver3.0
         txtEmailAddresses.Text = Trim(ListView4.SelectedItems(0).Text)
     End Sub
 
