@@ -44,8 +44,6 @@ Public Class InstAllForm
     Private Sub InstAllForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim ads As New ActiveDs.ADSystemInfo
         Dim nts As New ActiveDs.WinNTSystemInfo
-        Dim de As New System.Object
-        Dim de1 As New System.Object
         ' Any failure during load is skipped, leaving the affected fields at their defaults.
         On Error Resume Next
 

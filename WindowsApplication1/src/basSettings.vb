@@ -5,7 +5,7 @@ Module basSettings
     Public Sub SaveSettings(ByVal LV As System.Windows.Forms.ListView)
         Dim sKeyName As String
         Dim sHeader As String
-        Dim sItem As String
+        Dim sSection As String
         Dim sValue As String
         Dim i As Integer
         Dim Cnt As Integer
@@ -17,7 +17,7 @@ Module basSettings
         Cnt = Cnt - 1
         blnRealClick = False
         sIniFile = ThisApp.AppPath & "\" & strAppName & ".ini"
-        sItem = "SpamMover RuleSet1"
+        sSection = "SpamMover RuleSet1"
         With InstAllForm.ListView2.Items
             For i = 0 To Cnt
                 sHeader = .Item(i).SubItems(1).Text
@@ -41,25 +41,25 @@ Module basSettings
                 ' Keys are numbered from 1 with no gaps, because RestoreSettings reads from 1 and
                 ' stops at the first number where all four keys are empty.
                 sKeyName = "ConditionHeader" & CStr(i + 1)
-                ProfileSaveItem(sItem, sKeyName, sHeader, sIniFile)
+                ProfileSaveItem(sSection, sKeyName, sHeader, sIniFile)
                 sKeyName = "ConditionValue" & CStr(i + 1)
-                ProfileSaveItem(sItem, sKeyName, sValue, sIniFile)
+                ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
                 sKeyName = "Action" & CStr(i + 1)
                 sValue = .Item(i).SubItems(2).Text
-                ProfileSaveItem(sItem, sKeyName, sValue, sIniFile)
+                ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
                 sKeyName = "Target" & CStr(i + 1)
                 sValue = .Item(i).SubItems(3).Text
-                ProfileSaveItem(sItem, sKeyName, sValue, sIniFile)
+                ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
             Next i
         End With
-        sItem = "SpamMover PickupDir"
+        sSection = "SpamMover PickupDir"
         sKeyName = "Path"
         sValue = Trim(InstAllForm.txtPickup.Text)
-        ProfileSaveItem(sItem, sKeyName, sValue, sIniFile)
-        sItem = "SpamMover Cluster"
+        ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
+        sSection = "SpamMover Cluster"
         sKeyName = "Name"
         sValue = Trim(InstAllForm.txtClusterName.Text)
-        ProfileSaveItem(sItem, sKeyName, sValue, sIniFile)
+        ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
         blnRealClick = True
 
     End Sub
@@ -67,7 +67,7 @@ Module basSettings
     Public Sub RestoreSettings(ByVal LV As System.Windows.Forms.ListView)
 
         Dim i As Integer
-        Dim sItem As String
+        Dim sSection As String
         Dim sKey As String
         Dim sValue As String
         Dim Header As String
@@ -80,19 +80,19 @@ Module basSettings
         RestartComPlusApp(strAppName)
 
         sIniFile = ThisApp.AppPath & "\" & strAppName & ".ini"
-        sItem = "SpamMover RuleSet1"
+        sSection = "SpamMover RuleSet1"
         With InstAllForm.ListView2.Items
             .Clear()
             ' A rule whose four fields are all empty ends the list. At most 32767 rules are read.
             For i = 1 To 32767
                 sKey = "ConditionHeader" & CStr(i)
-                Header = ProfileGetItem(sItem, sKey, "", sIniFile)
+                Header = ProfileGetItem(sSection, sKey, "", sIniFile)
                 sKey = "ConditionValue" & CStr(i)
-                Value = ProfileGetItem(sItem, sKey, "", sIniFile)
+                Value = ProfileGetItem(sSection, sKey, "", sIniFile)
                 sKey = "Action" & CStr(i)
-                Action = ProfileGetItem(sItem, sKey, "", sIniFile)
+                Action = ProfileGetItem(sSection, sKey, "", sIniFile)
                 sKey = "Target" & CStr(i)
-                Target = ProfileGetItem(sItem, sKey, "", sIniFile)
+                Target = ProfileGetItem(sSection, sKey, "", sIniFile)
                 If ((Len(Header) < 1) And (Len(Value) < 1) And (Len(Action) < 1) And (Len(Target) < 1)) Then
                     Exit For
                 End If
@@ -122,9 +122,9 @@ Module basSettings
             Next i
         End With
 
-        sItem = "SpamMover PickupDir"
+        sSection = "SpamMover PickupDir"
         sKey = "Path"
-        sValue = ProfileGetItem(sItem, sKey, "", sIniFile)
+        sValue = ProfileGetItem(sSection, sKey, "", sIniFile)
         ' An empty or missing Path falls back to this fixed pickup folder.
         If (Len(sValue) < 1) Then
             sValue = "c:\Program files\Microsoft\Exchange Server\TransportRoles\Replay"
@@ -135,9 +135,9 @@ Module basSettings
         InstAllForm.txtPickup.Text = sValue
         blnRealClick = True
         sPrevtxtPickUpText = sValue
-        sItem = "SpamMover Cluster"
+        sSection = "SpamMover Cluster"
         sKey = "Name"
-        sValue = ProfileGetItem(sItem, sKey, "", sIniFile)
+        sValue = ProfileGetItem(sSection, sKey, "", sIniFile)
         ' An empty or missing cluster name falls back to ShortComputerName.
         If (Len(sValue) < 1) Then
             sValue = ShortComputerName
