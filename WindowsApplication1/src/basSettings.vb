@@ -40,14 +40,14 @@ Module basSettings
                 End If
                 ' Keys are numbered from 1 with no gaps, because RestoreSettings reads from 1 and
                 ' stops at the first number where all four keys are empty.
-                sKeyName = "ConditionHeader" & CStr(i + 1)
+                sKeyName = "ConditionHeader" & (i + 1)
                 ProfileSaveItem(sSection, sKeyName, sHeader, sIniFile)
-                sKeyName = "ConditionValue" & CStr(i + 1)
+                sKeyName = "ConditionValue" & (i + 1)
                 ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
-                sKeyName = "Action" & CStr(i + 1)
+                sKeyName = "Action" & (i + 1)
                 sValue = .Item(i).SubItems(2).Text
                 ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
-                sKeyName = "Target" & CStr(i + 1)
+                sKeyName = "Target" & (i + 1)
                 sValue = .Item(i).SubItems(3).Text
                 ProfileSaveItem(sSection, sKeyName, sValue, sIniFile)
             Next i
@@ -85,13 +85,13 @@ Module basSettings
             .Clear()
             ' A rule whose four fields are all empty ends the list. At most 32767 rules are read.
             For i = 1 To 32767
-                sKey = "ConditionHeader" & CStr(i)
+                sKey = "ConditionHeader" & i
                 Header = ProfileGetItem(sSection, sKey, "", sIniFile)
-                sKey = "ConditionValue" & CStr(i)
+                sKey = "ConditionValue" & i
                 Value = ProfileGetItem(sSection, sKey, "", sIniFile)
-                sKey = "Action" & CStr(i)
+                sKey = "Action" & i
                 Action = ProfileGetItem(sSection, sKey, "", sIniFile)
-                sKey = "Target" & CStr(i)
+                sKey = "Target" & i
                 Target = ProfileGetItem(sSection, sKey, "", sIniFile)
                 If ((Len(Header) < 1) And (Len(Value) < 1) And (Len(Action) < 1) And (Len(Target) < 1)) Then
                     Exit For
