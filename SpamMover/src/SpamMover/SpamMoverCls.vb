@@ -610,11 +610,11 @@ Public Class SpamMoverCls
         Dim Re As Interop.adodb.Record
         Dim aCon As Interop.adodb.Connection
         Dim nf As Integer
-        Dim Str, strTemp As String
+        Dim strRest, strTemp As String
         Re = New Interop.adodb.Record
         aCon = New Interop.adodb.Connection
 
-        Str = strSpamFolderName
+        strRest = strSpamFolderName
         strTemp = ""
 
         On Error Resume Next
@@ -622,14 +622,14 @@ Public Class SpamMoverCls
         aCon.Provider = "ExOLEDB.DataSource"
         aCon.Open(sURL)
 
-        nf = InStr(Str, "/")
+        nf = InStr(strRest, "/")
         If nf > 0 Then
-            strTemp = Left(Str, nf - 1)
-            ' Mid keeps the leading slash, so joining strTemp and Str rebuilds the path.
-            Str = Mid(Str, nf)
+            strTemp = Left(strRest, nf - 1)
+            ' Mid keeps the leading slash, so joining strTemp and strRest rebuilds the path.
+            strRest = Mid(strRest, nf)
         Else
-            strTemp = Str
-            Str = ""
+            strTemp = strRest
+            strRest = ""
         End If
 
         If StrComp(strTemp, "inbox", CompareMethod.Text) = 0 Then
@@ -644,7 +644,7 @@ Public Class SpamMoverCls
             Re.Close()
         End If
 
-        strSpamFolderName = strTemp & Str
+        strSpamFolderName = strTemp & strRest
 
         Re = Nothing
         aCon.Close()
@@ -722,16 +722,16 @@ Public Class SpamMoverCls
     ''' in that order. Otherwise the string is returned unchanged.
     ''' </summary>
     Function GetSMTPAddress(ByVal s As String) As String
-        Dim Tag1, Tag2, Tag3 As Integer
+        Dim nAtPos, nCloseTag, nOpenTag As Integer
         GetSMTPAddress = s
 
         'Make sure that string in the format of "Display Name <email address> is trimmed to and return email address
-        Tag2 = InStr(s, ">")
-        Tag1 = InStr(s, "@")
-        Tag3 = InStr(s, "<")
+        nCloseTag = InStr(s, ">")
+        nAtPos = InStr(s, "@")
+        nOpenTag = InStr(s, "<")
 
-        If Tag3 > 0 And Tag1 > Tag3 And Tag2 > Tag1 Then
-            GetSMTPAddress = Mid(Left(s, Tag2 - 1), Tag3 + 1)
+        If nOpenTag > 0 And nAtPos > nOpenTag And nCloseTag > nAtPos Then
+            GetSMTPAddress = Mid(Left(s, nCloseTag - 1), nOpenTag + 1)
         End If
 
     End Function
